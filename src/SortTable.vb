@@ -13,16 +13,16 @@ Public Class SortTable
     End Enum
 
     '*****************************************************************************
-    '　機能： 選択行を移動してテーブルをグリッドの表示順に並べ直す
+    '　機能： 選択行を移動してテーブルの行を並べ直す
     '　引数： table  (並べ替えるテーブル)、dataSource  (グリッドに表示中のテーブル)
     '　　　　 sortType  (並べ替えの種類)、rowIndex  (選択行のインデックス)
     '　戻値： なし
     '*****************************************************************************
     Public Sub DataSort(ByVal table As DataTable, ByVal dataSource As Object, ByVal sortType As SortType, ByVal rowIndex As Integer)
-        'グリッドの表示順の行の値(削除済みの行は含まない)
+        'グリッドに表示中の行の値
         Dim items As New List(Of Object())
-        For Each drv As DataRowView In CType(dataSource, DataTable).DefaultView
-            items.Add(drv.Row.ItemArray)
+        For Each dr As DataRow In CType(dataSource, DataTable).Rows
+            items.Add(dr.ItemArray)
         Next
 
         '移動先のインデックス(両端より先には移動しない)
@@ -42,10 +42,9 @@ Public Class SortTable
         items.RemoveAt(rowIndex)
         items.Insert(newIndex, item)
 
-        'テーブルを新しい順に作り直す
-        table.Rows.Clear()
-        For Each item In items
-            table.Rows.Add(item)
+        '新しい順に行の値を書き換える
+        For i As Integer = 0 To items.Count - 1
+            table.Rows(i).ItemArray = items(i)
         Next
     End Sub
 

@@ -384,7 +384,7 @@ Public Class frmPanorama
 
                     delFileList.Add(strFileName, Utils.AddBackslashEndsWith(SystemProperty.WorkspacePath, "\") & strFileName)
                     '選択行の削除
-                    dgv.Rows.RemoveAt(e.RowIndex)
+                    _xml.ds.Tables("FileInfo").Rows.RemoveAt(e.RowIndex)
                     checkChangeFlag = True
                 End If
 
