@@ -6,7 +6,7 @@ Public Class SystemProperty
     ''' <summary>ワークスペースフォルダ(パノラマ画像とパノラマXML)</summary>
     Public Shared ReadOnly Property WorkspacePath() As String
         Get
-            Return Path.Combine(My.Application.Info.DirectoryPath, "Workspace")
+            Return Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Workspace")
         End Get
     End Property
 
@@ -20,14 +20,14 @@ Public Class SystemProperty
     ''' <summary>最後に画像を読み込んだフォルダを保持するファイル</summary>
     Public Shared ReadOnly Property SourceImageDirPath() As String
         Get
-            Return Path.Combine(My.Application.Info.DirectoryPath, "SourceImageDir.txt")
+            Return Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "SourceImageDir.txt")
         End Get
     End Property
 
     ''' <summary>画面の位置とサイズを保持するファイル</summary>
     Public Shared ReadOnly Property WindowPositionPath() As String
         Get
-            Return Path.Combine(My.Application.Info.DirectoryPath, "WindowPosition.txt")
+            Return Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "WindowPosition.txt")
         End Get
     End Property
 End Class

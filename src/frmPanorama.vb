@@ -636,12 +636,12 @@ Public Class frmPanorama
         '新規行は無視
         If e.RowIndex <> dgv.NewRowIndex Then
             'データが更新されない時は無視
-            If dgv.IsCurrentCellDirty = False Then
+            If Object.Equals(e.FormattedValue, dgv(e.ColumnIndex, e.RowIndex).FormattedValue) Then
                 Exit Sub
             End If
 
             ' Only the display name is validated. Edits containing <, > or & are refused, as are
-            ' empty names, and unchanged cells pass because of the dirty check above.
+            ' empty names, and unchanged cells pass because of the check above.
             If dgv.Columns(e.ColumnIndex).Name = "DisplayName" Then
                 '表示名の時
                 If System.Text.RegularExpressions.Regex.IsMatch(e.FormattedValue.ToString, "[\<\>\&]", System.Text.RegularExpressions.RegexOptions.IgnoreCase) Then
