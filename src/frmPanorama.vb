@@ -653,6 +653,9 @@ Public Class frmPanorama
                     MessageBox.Show("表示名が空です。", "警告", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                     e.Cancel = True
                 End If
+                ' A refused edit goes back to the previous name; under Mono the form re-validates the
+                ' cell each time it is activated again, so the bad text would warn without end.
+                If e.Cancel Then dgv.CancelEdit()
             End If
         End If
     End Sub

@@ -130,8 +130,8 @@ Public Class PanoramaTests
         d.Run({OK, OK, OK, OK}, Sub()
                                     For Each refused As String In {"a<", "b>", "c&", ""}
                                         Assert.False(d.EditName(0, refused))
+                                        Assert.Equal("Ay", d.Form.dgvPanorama.CurrentCell.EditedFormattedValue)
                                     Next
-                                    d.Form.dgvPanorama.CancelEdit()
                                     Assert.Equal({"Ay"}, d.Names())
                                 End Sub)
         Assert.Equal({"警告", "警告", "警告", "警告"}, d.Captions)
