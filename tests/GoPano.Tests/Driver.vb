@@ -1,5 +1,3 @@
-Imports System.Reflection
-
 ''' <summary>
 ''' Lays out the files beside the program and runs frmPanorama as the program does, with
 ''' ShowDialog. The steps run in turn on the form's message loop; each message box or open-file
