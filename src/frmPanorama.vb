@@ -135,18 +135,19 @@ Public Class frmPanorama
             Dim dr As DataRow
 
             'DataGridViewに画像情報を追加
-            Try
-                For Each dr In _xml.ds.Tables("FileInfo").Rows
-                    strImgPath = String.Empty
-                    ' A workspace file takes precedence over a staged source. With neither, the
-                    ' path stays empty, FileStream throws, and the Catch ends the loop, leaving
-                    ' later rows without thumbnails.
-                    If File.Exists(Utils.AddBackslashEndsWith(SystemProperty.WorkspacePath, "\") & dr("FileName").ToString) Then
-                        strImgPath = Utils.AddBackslashEndsWith(SystemProperty.WorkspacePath, "\") & dr("FileName").ToString
-                    ElseIf addFileList.Contains(dr("FileName")) Then
-                        strImgPath = addFileList(dr("FileName")).ToString
-                    End If
+            For Each dr In _xml.ds.Tables("FileInfo").Rows
+                strImgPath = String.Empty
+                ' A workspace file takes precedence over a staged source. With neither, the
+                ' path stays empty, FileStream throws, and the Catch leaves this row without a
+                ' thumbnail; later rows still get theirs.
+                If File.Exists(Utils.AddBackslashEndsWith(SystemProperty.WorkspacePath, "\") & dr("FileName").ToString) Then
+                    strImgPath = Utils.AddBackslashEndsWith(SystemProperty.WorkspacePath, "\") & dr("FileName").ToString
+                ElseIf addFileList.Contains(dr("FileName")) Then
+                    strImgPath = addFileList(dr("FileName")).ToString
+                End If
 
+                drowImg = Nothing
+                Try
                     'ファイル開く
                     Using fs = New FileStream(strImgPath, FileMode.Open, FileAccess.Read)
                         'FileStreamで画像作成
@@ -155,12 +156,12 @@ Public Class frmPanorama
                         drowImg = DrowPanorama(drowImg, 200, 80)
                         fs.Close()
                     End Using
-                    'DGVに反映
-                    dgvPanorama.Rows(intSelCount).Cells("Image").Value = drowImg
-                    intSelCount += 1
-                Next
-            Catch ex As Exception
-            End Try
+                Catch ex As Exception
+                End Try
+                'DGVに反映
+                dgvPanorama.Rows(intSelCount).Cells("Image").Value = drowImg
+                intSelCount += 1
+            Next
             '画像情報が書き変わったフラグ
             checkChangeFlag = True
         End If
@@ -204,16 +205,19 @@ Public Class frmPanorama
 
             'DataGridViewに画像情報の追加
             For Each dr In _xml.ds.Tables("FileInfo").Rows
-                'ファイルを開く
-                Using fs = New FileStream(Utils.AddBackslashEndsWith(SystemProperty.WorkspacePath, "\") & dr("FileName").ToString, FileMode.Open, FileAccess.Read)
-                    'FileStreamで画像作成
-                    drowImg = Image.FromStream(fs, False)
-                    'パノラマ用に描画
-                    drowImg = DrowPanorama(drowImg, 200, 80)
-                    fs.Close()
-                End Using
-                'DGVに反映
-                dgvPanorama.Rows(intSelCount).Cells("Image").Value = drowImg
+                ' A listed file missing from the workspace leaves its row without a thumbnail.
+                If File.Exists(Utils.AddBackslashEndsWith(SystemProperty.WorkspacePath, "\") & dr("FileName").ToString) Then
+                    'ファイルを開く
+                    Using fs = New FileStream(Utils.AddBackslashEndsWith(SystemProperty.WorkspacePath, "\") & dr("FileName").ToString, FileMode.Open, FileAccess.Read)
+                        'FileStreamで画像作成
+                        drowImg = Image.FromStream(fs, False)
+                        'パノラマ用に描画
+                        drowImg = DrowPanorama(drowImg, 200, 80)
+                        fs.Close()
+                    End Using
+                    'DGVに反映
+                    dgvPanorama.Rows(intSelCount).Cells("Image").Value = drowImg
+                End If
                 intSelCount += 1
             Next
         End If

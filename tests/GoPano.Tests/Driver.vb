@@ -129,12 +129,14 @@ Friend Class Driver
         Return Form.dgvPanorama.Rows.Cast(Of DataGridViewRow).Select(Function(r) r.Cells("DisplayName").Value.ToString).ToArray()
     End Function
 
-    ''' <summary>The colour at the centre of each row's thumbnail, in grid order.</summary>
+    ''' <summary>The colour at the centre of each row's thumbnail, in grid order; Empty for none.</summary>
     Public Function Thumbnails() As Color()
-        Return Form.dgvPanorama.Rows.Cast(Of DataGridViewRow).Select(Function(r) Dominant(CType(r.Cells("Image").Value, Bitmap).GetPixel(100, 40))).ToArray()
+        Return Form.dgvPanorama.Rows.Cast(Of DataGridViewRow).Select(Function(r) Dominant(r.Cells("Image").Value)).ToArray()
     End Function
 
-    Private Shared Function Dominant(ByVal c As Color) As Color
+    Private Shared Function Dominant(ByVal thumbnail As Bitmap) As Color
+        If thumbnail Is Nothing Then Return Color.Empty
+        Dim c As Color = thumbnail.GetPixel(100, 40)
         If c.R > 128 Then Return Color.Red
         If c.G > 128 Then Return Color.Lime
         Return Color.Blue

@@ -21,6 +21,11 @@ Public Class PanoramaTests
                       Assert.Equal({Color.Red, Color.Lime}, d.Thumbnails())
                       Assert.Equal(New Size(200, 80), d.Form.dgvPanorama.Rows(1).Cells("Image").Value.Size)
                   End Sub)
+        ' A listed image missing from the workspace leaves only its own row without a thumbnail.
+        d = New Driver("a.jpg|Ay", "b.jpg|Bee")
+        File.Delete(InWorkspace("a.jpg"))
+        d.Run({}, Sub() Assert.Equal({"Ay", "Bee"}, d.Names()),
+              Sub() Assert.Equal({Color.Empty, Color.Lime}, d.Thumbnails()))
     End Sub
 
     <Fact>
@@ -50,9 +55,12 @@ Public Class PanoramaTests
               Sub() Assert.Equal({"Ay", "Bee"}, d.Names()),
               Sub() d.ClickDelete(0),
               Sub() Assert.Equal({"Bee"}, d.Names()),
+              Sub() d.Drop(d.Source("n.jpg", Color.Blue)),
+              Sub() Assert.Equal({"Bee", "n"}, d.Names()),
+              Sub() Assert.Equal({Color.Lime, Color.Blue}, d.Thumbnails()),
               Sub() d.Form.btnAdd.PerformClick())
         Assert.False(File.Exists(InWorkspace("a.jpg")))
-        Assert.Equal({"b.jpg|Bee"}, Driver.SavedRows())
+        Assert.Equal({"b.jpg|Bee", "n.jpg|n"}, Driver.SavedRows())
     End Sub
 
     <Fact>
@@ -70,6 +78,13 @@ Public Class PanoramaTests
               Sub() Assert.Equal({Color.Red, Color.Blue, Color.Lime}, d.Thumbnails()),
               Sub() d.Form.btnAdd.PerformClick())
         Assert.Equal({"a.jpg|A", "c.jpg|C", "b.jpg|B"}, Driver.SavedRows())
+        ' A listed image gone from the workspace costs only its own row its thumbnail.
+        d = New Driver("a.jpg|A", "b.jpg|B", "c.jpg|C")
+        d.Run({}, Sub() File.Delete(InWorkspace("b.jpg")),
+              Sub() d.Form.dgvPanorama.CurrentCell = d.Form.dgvPanorama.Rows(1).Cells("DisplayName"),
+              Sub() d.Form.btnTop.PerformClick(),
+              Sub() Assert.Equal({"B", "A", "C"}, d.Names()),
+              Sub() Assert.Equal({Color.Empty, Color.Red, Color.Blue}, d.Thumbnails()))
     End Sub
 
     <Fact>
