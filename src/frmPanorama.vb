@@ -151,9 +151,10 @@ Public Class frmPanorama
                     'ファイル開く
                     Using fs = New FileStream(strImgPath, FileMode.Open, FileAccess.Read)
                         'FileStreamで画像作成
-                        drowImg = Image.FromStream(fs, False)
-                        'パノラマ用に描画
-                        drowImg = DrowPanorama(drowImg, 200, 80)
+                        Using img As Image = Image.FromStream(fs, False)
+                            'パノラマ用に描画
+                            drowImg = DrowPanorama(img, 200, 80)
+                        End Using
                         fs.Close()
                     End Using
                 Catch ex As Exception
