@@ -255,7 +255,7 @@ Public Class frmPanorama
                             ' Copies run before deletes. A name cannot be in both lists at once,
                             ' because each side removes it from the other, so a delete never
                             ' removes a file that was just copied.
-                            File.Copy(addFileList(strAddFile).ToString, Utils.AddBackslashEndsWith(SystemProperty.WorkspacePath, "\") & strAddFile.ToString, True)
+                            File.Copy(addFileList(strAddFile).ToString, Utils.AddBackslashEndsWith(SystemProperty.WorkspacePath, "\") & strAddFile, True)
                         End If
                     Next
                     For Each strDelFile As String In delFileList.Keys
@@ -377,10 +377,9 @@ Public Class frmPanorama
                 '削除のダイアログを表示
                 If MessageBox.Show("画像情報を削除しますか？", "確認", MessageBoxButtons.OKCancel, _
                                    MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = Windows.Forms.DialogResult.OK Then
-                    ' The file name must be read before RemoveAt below, because removing the bound
-                    ' row drops its DataRow from the table.
+                    ' The file name must be read before RemoveAt below, because removing the DataRow
+                    ' also removes its grid row.
                     Dim strFileName As String = dgv.Rows(dgv.CurrentRow.Index).Cells("FileName").Value.ToString
-                    Dim strFilePath As String = Utils.AddBackslashEndsWith(SystemProperty.WorkspacePath, "\") & strFileName
 
                     '削除ファイル名に情報を追加
                     If addFileList.Contains(strFileName) Then
@@ -596,9 +595,8 @@ Public Class frmPanorama
             End Using
 
             _xml.ds.Tables("FileInfo").Rows.Add(_xml.ds.Tables("FileInfo").NewRow)
-            ' After Rows.Add the count is at least 1, so this is always the last index. The new
-            ' DataRow shows as the last grid row because every column is NotSortable.
-            Dim rowCount As Integer = IIf(_xml.ds.Tables("FileInfo").Rows.Count >= 1, _xml.ds.Tables("FileInfo").Rows.Count - 1, 0)
+            ' The new DataRow shows as the last grid row because every column is NotSortable.
+            Dim rowCount As Integer = _xml.ds.Tables("FileInfo").Rows.Count - 1
 
             'DGVに反映
             dgvPanorama.Rows(rowCount).Cells("Image").Value = drowImg
@@ -606,7 +604,7 @@ Public Class frmPanorama
             dgvPanorama.Rows(rowCount).Cells("DisplayName").Value = System.IO.Path.GetFileNameWithoutExtension(path)
 
             '起動時に読み込んだパノラマ用画像パスと追加・削除された情報を持っておく
-            addFileList.Add(_xml.ds.Tables("FileInfo").Rows(rowCount).Item("FileName").ToString, path.ToString)
+            addFileList.Add(_xml.ds.Tables("FileInfo").Rows(rowCount).Item("FileName").ToString, path)
             ' Re-adding a file deleted earlier in this session cancels its pending delete, so the
             ' fresh copy made on save is not removed.
             If delFileList.Contains(strFileName) Then
