@@ -354,11 +354,11 @@ Public Class frmPanorama
                 dgvCol.HeaderCell.Style.Alignment = DataGridViewContentAlignment.MiddleCenter  'アラインメントプロパティの設定
             Next dgvCol
 
-            Dim cmdColumn As DataGridViewRow
-            For Each cmdColumn In .Rows
+            Dim dgvRow As DataGridViewRow
+            For Each dgvRow In .Rows
                 ' 80 matches the thumbnail height passed to DrowPanorama.
-                cmdColumn.Height = 80
-            Next cmdColumn
+                dgvRow.Height = 80
+            Next dgvRow
         End With
     End Sub
 
@@ -596,15 +596,15 @@ Public Class frmPanorama
 
             _xml.ds.Tables("FileInfo").Rows.Add(_xml.ds.Tables("FileInfo").NewRow)
             ' The new DataRow shows as the last grid row because every column is NotSortable.
-            Dim rowCount As Integer = _xml.ds.Tables("FileInfo").Rows.Count - 1
+            Dim rowIndex As Integer = _xml.ds.Tables("FileInfo").Rows.Count - 1
 
             'DGVに反映
-            dgvPanorama.Rows(rowCount).Cells("Image").Value = drowImg
-            dgvPanorama.Rows(rowCount).Cells("FileName").Value = strFileName
-            dgvPanorama.Rows(rowCount).Cells("DisplayName").Value = System.IO.Path.GetFileNameWithoutExtension(path)
+            dgvPanorama.Rows(rowIndex).Cells("Image").Value = drowImg
+            dgvPanorama.Rows(rowIndex).Cells("FileName").Value = strFileName
+            dgvPanorama.Rows(rowIndex).Cells("DisplayName").Value = System.IO.Path.GetFileNameWithoutExtension(path)
 
             '起動時に読み込んだパノラマ用画像パスと追加・削除された情報を持っておく
-            addFileList.Add(_xml.ds.Tables("FileInfo").Rows(rowCount).Item("FileName").ToString, path)
+            addFileList.Add(_xml.ds.Tables("FileInfo").Rows(rowIndex).Item("FileName").ToString, path)
             ' Re-adding a file deleted earlier in this session cancels its pending delete, so the
             ' fresh copy made on save is not removed.
             If delFileList.Contains(strFileName) Then
