@@ -12,7 +12,7 @@ Public Class PanoramaTests
     End Function
 
     <Fact>
-    Public Sub J1_LoadShowsSavedListInOrderWithThumbnails()
+    Public Sub LoadShowsSavedListInOrderWithThumbnails()
         Dim d As New Driver("b.jpg|Bee", "a.jpg|Ay")
         File.WriteAllText(SystemProperty.WindowPositionPath, "30,40,900,600")
         d.Run({}, Sub()
@@ -29,7 +29,7 @@ Public Class PanoramaTests
     End Sub
 
     <Fact>
-    Public Sub J2_FileDialogAppendsChosenImagesFromTheLastFolder()
+    Public Sub FileDialogAppendsChosenImagesFromTheLastFolder()
         Dim d As New Driver("a.jpg|Ay")
         d.Source("c1.jpg", Color.Lime)
         d.Source("c2.jpg", Color.Blue)
@@ -41,7 +41,7 @@ Public Class PanoramaTests
     End Sub
 
     <Fact>
-    Public Sub J3_DropAppendsJpegsAndIgnoresOtherFiles()
+    Public Sub DropAppendsJpegsAndIgnoresOtherFiles()
         Dim d As New Driver("a.jpg|Ay")
         d.Run({OK}, Sub() d.Drop(d.Source("d1.JPG", Color.Lime), Path.Combine(d.SourceDir, "note.txt"), d.Source("d2.jpeg", Color.Blue)),
               Sub() Assert.Equal({"Ay", "d1", "d2"}, d.Names()),
@@ -49,7 +49,7 @@ Public Class PanoramaTests
     End Sub
 
     <Fact>
-    Public Sub J4_DeletedRowIsGoneAndItsFileRemovedOnSave()
+    Public Sub DeletedRowIsGoneAndItsFileRemovedOnSave()
         Dim d As New Driver("a.jpg|Ay", "b.jpg|Bee")
         d.Run({Cancel, OK, OK}, Sub() d.ClickDelete(0),
               Sub() Assert.Equal({"Ay", "Bee"}, d.Names()),
@@ -64,7 +64,7 @@ Public Class PanoramaTests
     End Sub
 
     <Fact>
-    Public Sub J5_ArrowsMoveTheCurrentRowWithItsThumbnail()
+    Public Sub ArrowsMoveTheCurrentRowWithItsThumbnail()
         Dim d As New Driver("a.jpg|A", "b.jpg|B", "c.jpg|C")
         d.Run({OK}, Sub() d.Form.dgvPanorama.CurrentCell = d.Form.dgvPanorama.Rows(2).Cells("DisplayName"),
               Sub() d.Form.btnTop.PerformClick(),
@@ -88,7 +88,7 @@ Public Class PanoramaTests
     End Sub
 
     <Fact>
-    Public Sub J6_EditedDisplayNameIsSaved()
+    Public Sub EditedDisplayNameIsSaved()
         Dim d As New Driver("a.jpg|Ay", "b.jpg|Bee")
         d.Run({OK}, Sub() Assert.True(d.EditName(1, "New name")),
               Sub() d.Form.btnAdd.PerformClick())
@@ -96,7 +96,7 @@ Public Class PanoramaTests
     End Sub
 
     <Fact>
-    Public Sub J7_RegisterCopiesAddedImagesAndWritesTheList()
+    Public Sub RegisterCopiesAddedImagesAndWritesTheList()
         Dim d As New Driver("a.jpg|Ay")
         d.Run({OK}, Sub() d.Drop(d.Source("n.jpg", Color.Lime)),
               Sub() d.Form.btnAdd.PerformClick())
@@ -106,7 +106,7 @@ Public Class PanoramaTests
     End Sub
 
     <Fact>
-    Public Sub J8_CloseAsksFirstAndKeepsOnlyFolderAndPosition()
+    Public Sub CloseAsksFirstAndKeepsOnlyFolderAndPosition()
         Dim d As New Driver("a.jpg|Ay")
         File.WriteAllText(SystemProperty.SourceImageDirPath, SystemProperty.WorkspacePath)
         d.Run({"""" & d.Source("n.jpg", Color.Lime) & """", Cancel, OK}, Sub() d.Form.btnFileRead.PerformClick(),
